@@ -225,7 +225,7 @@ Partial Class Form1
         'DF870Comm1
         '
         Me.DF870Comm1.Age = 5
-        Me.DF870Comm1.BaudRate = DF870CommControl.DF870Comm.BAUD_RATE.BAUD_RATE_9600
+        Me.DF870Comm1.BaudRate = DF870CommControl.DF870Comm.BAUD_RATE.BR_9600
         Me.DF870Comm1.BHeight = 100.0!
         Me.DF870Comm1.ClothesRevise = 0.0!
         Me.DF870Comm1.CT_Measure = CType(0, Long)

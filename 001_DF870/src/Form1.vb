@@ -299,14 +299,14 @@ Public Class Form1
 
         With DF870Comm1
             Select Case WorkingMode
-                ' NG_MEASURING resumes polling of the settings file and rearms the OK counter.
-                Case .NG_MEASURING
+                ' WM_WEIGHT resumes polling of the settings file and rearms the OK counter.
+                Case .WM_WEIGHT
                     Timer1.Enabled = True
                     回数 = 0
-                Case .OK_MEASURING      '測定データが確定した
+                Case .WM_COMPLETE      '測定データが確定した
                     回数 = 回数 + 1
-                    ' Only the first OK_MEASURING after a reset is processed. The 2nd and 3rd are
-                    ' ignored, and the 3rd resets the count. With no NG_MEASURING in between, the
+                    ' Only the first WM_COMPLETE after a reset is processed. The 2nd and 3rd are
+                    ' ignored, and the 3rd resets the count. With no WM_WEIGHT in between, the
                     ' 1st, 4th, 7th and so on are taken.
                     If 回数 > 1 Then
                         If 回数 = 3 Then
@@ -339,9 +339,9 @@ Public Class Form1
     End Sub
 
     Private Sub Comm1_Ready(WorkingMode As Integer) Handles DF870Comm1.Ready
-        ' Reaching SET_RANGE after a send clears the flag, so later errors are no longer reported
-        ' as BODY_TYPE.
-        If WorkingMode = DF870Comm1.SET_RANGE And 個人情報送信 = True Then
+        ' Reaching WM_WAIT_MEAKEY after a send clears the flag, so later errors are no longer reported
+        ' as WM_SEND_GUEST.
+        If WorkingMode = DF870Comm1.WM_WAIT_MEAKEY And 個人情報送信 = True Then
             個人情報送信 = False
         End If
     End Sub
@@ -350,17 +350,17 @@ Public Class Form1
         Dim 処理 As Integer
 
         Select Case ErrCode
-            Case DF870Comm1.CONNECT_WAIT,
-                DF870Comm1.INPUT_ERROR,
-                DF870Comm1.SET_ERROR
-                ' State shown in the message: WRITE_CHECK during startup, BODY_TYPE while personal
+            Case DF870Comm1.ERR_TIMEOUT,
+                DF870Comm1.ERR_BCC,
+                DF870Comm1.ERR_NAK
+                ' State shown in the message: WRITE_CHECK during startup, WM_SEND_GUEST while personal
                 ' data is being sent, otherwise the control's current mode. The send flag is
-                ' cleared so BODY_TYPE is reported once.
+                ' cleared so WM_SEND_GUEST is reported once.
                 If ロード中 = True Then
                     処理 = DF870Comm1.WRITE_CHECK
                 ElseIf 個人情報送信 = True Then
                     個人情報送信 = False
-                    処理 = DF870Comm1.BODY_TYPE
+                    処理 = DF870Comm1.WM_SEND_GUEST
                 Else
                     処理 = DF870Comm1.WorkingMode
                 End If
@@ -368,7 +368,7 @@ Public Class Form1
             ' Error code 22 only restarts the settings-file polling.
             Case 22
                 Timer1.Enabled = True
-            Case DF870Comm1.COM_STEP_ERR
+            Case DF870Comm1.ERR_PORT
                 ' During a port check the error is only recorded in エラーなし. Otherwise the port is
                 ' closed and the button is reset to 接続.
                 If ポートチェック中 = True Then
@@ -559,7 +559,7 @@ Public Class Form1
                 設定文字列 = Mid(設定文字列, 開始位置 + 1)
             Loop Until 設定文字列 = String.Empty
             ' Timer1 stays off after a change while Timer2 sends the values. It restarts only on
-            ' NG_MEASURING or error 22.
+            ' WM_WEIGHT or error 22.
             Timer2.Enabled = True
             Exit Sub
         End If
@@ -578,9 +578,9 @@ Public Class Form1
 
         '個人情報を送信する
         With DF870Comm1
-            ' Personal data is sent only in the NG_MEASURING state. Otherwise this retries every
+            ' Personal data is sent only in the WM_WEIGHT state. Otherwise this retries every
             ' 100 ms until the device reaches it.
-            If .WorkingMode = .NG_MEASURING Then
+            If .WorkingMode = .WM_WEIGHT Then
 
                 ' Val returns 0 for empty or non-numeric fields and always reads a period as the
                 ' decimal point.
@@ -626,7 +626,7 @@ Public Class Form1
         With DF870Comm1
             測定データ(M_M_YEAR) = Year(.M_Date)                  '測定年
             測定データ(M_M_MONTH) = Month(.M_Date)                '測定月
-            測定データ(M_M_DAY) = Day(.M_Date)                    '測定日
+            測定データ(M_M_DAY) = DateAndTime.Day(.M_Date)                 '測定日
             測定日 = .M_Date                                      '測定日（日付型）
             測定データ(M_SEX) = .Sex                              '性別
             測定データ(M_AGE) = .Age                              '年令

@@ -179,6 +179,7 @@ Public Class DF870Comm
     Public Const WM_RESEND As Integer = 22
     Public Const WM_COM_PERSONAL As Integer = 23
     Public Const WM_COMM_CHECK As Integer = 24
+    Public Const WRITE_CHECK As Integer = 25 '起動中の確認
 
     '-------- DF870コマンド --------
     Public Const H_Command As String = "ZS"
@@ -345,6 +346,7 @@ Public Class DF870Comm
 
 
     Public Guest_Kind As Integer 'ゲスト測定の種類
+    Public Const M_GWRITE As Integer = 0 'ゲスト測定：個人データ・着衣補正値・CT
 
     '-------- 通信制御部分 --------
     Public SOH As String
@@ -2930,7 +2932,7 @@ Check_End:
     End Sub
 
     '-------- 送信：小数点以下の桁数を指定して6桁の数値文字列を作成する --------
-    Private Function Make_SixText(ByVal Kind As Integer, ByVal S_Val) As String
+    Private Function Make_SixText(ByVal Kind As Integer, ByVal S_Val As Object) As String
         ' Returns the value right-aligned in six characters with a trailing comma. Kind gives the
         ' number of decimals. For example, Kind 1 and 165.5 give " 165.5,", and Kind 0 and 20 give
         ' "    20,". Right keeps only the last six characters of a longer result.
@@ -3142,7 +3144,7 @@ Check_End:
     ''' with Data_Num 0 to 10. Values are compared late-bound as Object. The tables are rebuilt on
     ''' every call, so limits are available even before the port is used.
     ''' </summary>
-    Private Function Check_Limit(Kind As Integer, Data_Num As Integer, ByVal Data_Val) As Object
+    Private Function Check_Limit(Kind As Integer, Data_Num As Integer, ByVal Data_Val As Object) As Object
         '********************************************
         '上下限の範囲内に値を収める
         '********************************************
