@@ -2020,6 +2020,33 @@ Public Class DF870Comm
         Pre_Method()
     End Sub
 
+    '********************************************
+    '   メモリデータの読み込み(End_Dateまで)
+    '********************************************
+    Public Sub Read_Memory()
+
+        F_Method = METHOD_PRE_MEM
+        Pro_WorkingMode = WM_PRE_MEM
+        Pre_Method()
+    End Sub
+
+    '********************************************
+    '   個人番号(ID)の設定・クリア
+    '********************************************
+    Public Sub Set_Personal()
+
+        F_Method = METHOD_SET_PERSONAL
+        Pro_WorkingMode = WM_SET_PERSONAL
+        Pre_Method()
+    End Sub
+
+    Public Sub Clear_Personal()
+
+        F_Method = METHOD_CLEAR_PERSONAL
+        Pro_WorkingMode = WM_CLEAR_PERSONAL
+        Pre_Method()
+    End Sub
+
 
     '********************************************
     '個人データ・測定データをクリアする
@@ -2865,7 +2892,7 @@ Check_End:
         Select Case Kind
             Case "NAK"
                 Pro_ErrCode = ERR_NAK
-            Case "TO_0", "TO_2", "Output"
+            Case "TO_0", "TO_2", "TO_Out"
                 Pro_ErrCode = ERR_TIMEOUT
 
             Case "BCC"
@@ -2901,7 +2928,7 @@ Check_End:
             Case "TO_2"
                 Cnt_T_Two = Cnt_T_Two + 1
                 Cnt = Cnt_T_Two
-            Case "Out"
+            Case "TO_Out"
                 Cnt_Output = Cnt_Output + 1
                 Cnt = Cnt_Output
         End Select
@@ -2988,7 +3015,7 @@ Check_End:
                     A_Text = A_Text & S_Text
                 Else
                     'ゲストインピーダンス
-                    A_Text = Imp_Header(I_FQ)
+                    A_Text = A_Text & Imp_Header(I_FQ)
                     Dim Offset As Integer
 
                     If Guest_Kind = 1 Then
