@@ -196,7 +196,7 @@ Public Class DF870Device
         End If
     End Sub
 
-    Private Sub Write(data As String)
+    Public Sub Write(data As String)
         Dim bytes = Text.Encoding.ASCII.GetBytes(data)
         SyncLock Link
             Link.Write(bytes, 0, bytes.Length)
