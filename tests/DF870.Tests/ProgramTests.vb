@@ -98,6 +98,26 @@ Public Class ProgramTests
             WriteSettings("1,40,165.0,85,0.5,3")
             Assert.True(Link.WaitFor(Function() link.Received("ZS05") IsNot Nothing))
             Assert.Equal("ZS05,WA85,HI165.0,AG40,SE1,CA0.50,CT3,", link.Received("ZS05"))
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Close_SavesTheBaudChoice()
+        Using link As New Link(11)
+            For Each choice In {3, 2}
+                Using form As New DF870通信ソフト.Form1
+                    form.Show()
+                    Find(Of ComboBox)(form, "cmbBuadRate").SelectedIndex = choice
+                    Connect(form, link)
+                    form.Close()
+                End Using
+                Using form As New DF870通信ソフト.Form1
+                    form.Show()
+                    Assert.Equal(choice, Find(Of ComboBox)(form, "cmbBuadRate").SelectedIndex)
+                    form.Close()
+                End Using
+            Next
         End Using
     End Sub
 End Class
