@@ -142,7 +142,12 @@ Public Class DF870Device
         Dim text As New Text.StringBuilder
         Dim state = 0
         Do
-            Dim count = Link.Read(buffer, 0, buffer.Length)
+            Dim count As Integer
+            Try
+                count = Link.Read(buffer, 0, buffer.Length)
+            Catch ex As IOException
+                Exit Do ' the link closed
+            End Try
             If count <= 0 Then Exit Do
             For i = 0 To count - 1
                 Dim c = ChrW(buffer(i))
@@ -199,8 +204,12 @@ Public Class DF870Device
     Public Sub Write(data As String)
         Dim bytes = Text.Encoding.ASCII.GetBytes(data)
         SyncLock Link
-            Link.Write(bytes, 0, bytes.Length)
-            Link.Flush()
+            Try
+                Link.Write(bytes, 0, bytes.Length)
+                Link.Flush()
+            Catch ex As ObjectDisposedException
+                ' the stand-in has been closed while it was still answering
+            End Try
         End SyncLock
     End Sub
 

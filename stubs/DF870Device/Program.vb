@@ -14,14 +14,14 @@ Public Module Program
                 items.Add(args(i))
             End If
         Next
+        If Not items.Exists(Function(item) item.StartsWith("WT=")) Then
+            Console.Error.WriteLine("No weight: give WT=<kg> and the result fields as ID=value.")
+            Return
+        End If
         Using device As New DF870Device(n)
             For Each item In items
                 device.Result(Split(item, "=")(0)) = Split(item, "=")(1)
             Next
-            If Not device.Result.ContainsKey("WT") Then
-                Console.Error.WriteLine("No weight: give WT=<kg> and the result fields as ID=value.")
-                Return
-            End If
             Console.WriteLine("DF870 stand-in on " & device.PortName & ". Enter: someone steps on; q: quit.")
             Do
                 Dim line = Console.ReadLine()
