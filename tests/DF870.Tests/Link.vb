@@ -17,7 +17,7 @@ Public Class Link
         Device = New DF870Device.DF870Device(n)
         Device.Log = Sub(line) Add(Printed, line)
         For Each item In Split("WT=62.4 BP=22.5 CP=20.1 DP=20.3 EP=24.2 FP=24.8 VF=80 WX=25.3 WK=1.31 WL=1.28 WM=4.62 WN=4.55 " &
-                               "MB=40.5 MC=38.2 ME=37.9 MF=44.1 MG=43.8 SR=19.86 SI=6.9 BL=1432.6 BN=1410 BV=2.6 WV=34.2")
+                               "MB=40.5 MC=38.2 ME=37.9 MF=44.1 MG=43.8 SS=19.86 SI=6.9 BL=1432.6 BN=1410 BV=2.6 WV=34.2")
             Device.Result(Split(item, "=")(0)) = Split(item, "=")(1)
         Next
     End Sub
