@@ -20,6 +20,26 @@ Public Class ProgramTests
         Return button
     End Function
 
+    ''' <summary>Runs action, pressing OK on the message box that the program shows meanwhile; returns its text.</summary>
+    Private Shared Function MessageOf(action As Action) As String
+        Dim text As String = Nothing
+        Dim closer As New Windows.Forms.Timer With {.Interval = 50}
+        AddHandler closer.Tick,
+            Sub()
+                For Each box In Application.OpenForms.Cast(Of Form).Where(Function(f) f.GetType().Name = "MessageBoxForm").ToList()
+                    Dim flags = Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic
+                    text = CStr(box.GetType().GetField("msgbox_text", flags).GetValue(box))
+                    Dim ok = DirectCast(box.GetType().GetField("buttons", flags).GetValue(box), Button())(0)
+                    box.BeginInvoke(New MethodInvoker(AddressOf ok.PerformClick))
+                Next
+            End Sub
+        closer.Start()
+        action()
+        Link.WaitFor(Function() text IsNot Nothing, 15)
+        closer.Dispose()
+        Return text
+    End Function
+
     ''' <summary>A new first line in the settings file, later than the one the program saw.</summary>
     Private Shared Sub WriteSettings(line As String)
         File.WriteAllText(Settings, line & vbCrLf)
@@ -119,5 +139,76 @@ Public Class ProgramTests
                 End Using
             Next
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub Version_DoubleClickShowsIt()
+        Using form As New DF870通信ソフト.Form1
+            form.Show()
+            Dim click = GetType(Control).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+            Assert.Equal("バージョンは1.00です。", MessageOf(Sub() click.Invoke(form, {New MouseEventArgs(MouseButtons.Left, 2, 10, 10, 0)})))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MissingCommControlDll_IsReportedAndLoadingGoesOn()
+        Dim here = Environment.CurrentDirectory
+        Environment.CurrentDirectory = Path.GetTempPath()
+        Try
+            Using form As New DF870通信ソフト.Form1
+                Assert.Equal("DF870CommControl.dllが見つかりません", MessageOf(AddressOf form.Show))
+                Assert.Equal(24, Find(Of DataGridView)(form, "FG_Data").Rows.Count)
+            End Using
+        Finally
+            Environment.CurrentDirectory = here
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Connect_RefusedPortGivesTheMessageAndTheButtonStaysConnect()
+        Using form As New DF870通信ソフト.Form1
+            form.Show()
+            Dim ports = Find(Of ComboBox)(form, "cmbPortName")
+            ports.Items.Add("/dev/ttyUSB98")
+            ports.SelectedItem = "/dev/ttyUSB98"
+            Dim button = Find(Of Button)(form, "ConnectButton")
+            Assert.Equal("通信エラー", MessageOf(AddressOf button.PerformClick))
+            Assert.Equal("接続", button.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CommunicationError_GivesTheMessageWithStateAndCode()
+        Using link As New Link(11), form As New DF870通信ソフト.Form1
+            Connect(form, link)
+            link.Device.Play()
+            Link.WaitFor(Function() False, 1)
+            link.Device.Mute = True
+            Dim text = MessageOf(Sub() WriteSettings("0,35,170.5,80,1.0,12"))
+            Assert.Contains("通信エラーが発生しました。", text)
+            Assert.Contains("発生状態：" & DF870CommControl.DF870Comm.WM_SEND_GUEST & "　　エラーコード：" & DF870CommControl.DF870Comm.ERR_TIMEOUT, text)
+            form.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ResultFileThatCannotBeOpened_AsksToCloseItAndRetries()
+        Dim results = Path.Combine(Folder, "データ読み出しファイル.csv")
+        File.Delete(results)
+        Directory.CreateDirectory(results)
+        Try
+            Using link As New Link(11), form As New DF870通信ソフト.Form1
+                Connect(form, link)
+                link.Device.Play()
+                Link.WaitFor(Function() False, 1)
+                Assert.StartsWith("データ読み出しファイル.csvを閉じて下さい。", MessageOf(Sub() WriteSettings("0,35,170.5,80,1.0,12")))
+                Directory.Delete(results)
+                Assert.True(Link.WaitFor(Function() File.Exists(results)))
+                Assert.Contains(""",""0"",""35"",""170.5"",""80"",""62.4"",", File.ReadAllText(results))
+                form.Close()
+            End Using
+        Finally
+            If Directory.Exists(results) Then Directory.Delete(results)
+        End Try
     End Sub
 End Class
