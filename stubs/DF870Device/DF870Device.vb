@@ -37,8 +37,7 @@ Public Class DF870Device
     Public Sub New(n As Integer)
         PortName = "/dev/ttyUSB" & n
         Own = "/tmp/df870-device" & n
-        File.Delete(PortName)
-        File.Delete(Own)
+        Unlink()
         Socat = Process.Start(New ProcessStartInfo("socat", "pty,raw,echo=0,link=" & PortName & " pty,raw,echo=0,link=" & Own) With {.UseShellExecute = False})
         For i = 1 To 100
             If File.Exists(PortName) AndAlso File.Exists(Own) Then Exit For
@@ -217,7 +216,13 @@ Public Class DF870Device
         If Not Socat.HasExited Then Socat.Kill()
         Socat.WaitForExit()
         Link.Dispose()
-        File.Delete(PortName)
-        File.Delete(Own)
+        Unlink()
+    End Sub
+
+    ''' <summary>Removes the links to the pty; a real device of that name is left alone.</summary>
+    Private Sub Unlink()
+        For Each name In {PortName, Own}
+            If File.Exists(name) AndAlso (File.GetAttributes(name) And FileAttributes.ReparsePoint) <> 0 Then File.Delete(name)
+        Next
     End Sub
 End Class
