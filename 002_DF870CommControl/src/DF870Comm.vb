@@ -328,7 +328,7 @@ Public Class DF870Comm
     Public Const S_WAIT_R As String = "R"
     Public Const S_ZEROERR As String = "Z"
 
-    Public F_Method As Integer
+    Public F_Method As Integer = METHOD_CLEAR
 
     Public Send_Num As Integer  '送信済みの文字数
 
@@ -2557,9 +2557,8 @@ Public Class DF870Comm
         F_Sub = F_Method  '必ず先に代入
         W_PreMode = Pro_WorkingMode
 
-        F_Method = METHOD_CLEAR  '受信終了したのでクリアする
-
         If Check_BCC() = True Then
+            F_Method = METHOD_CLEAR  '受信終了したのでクリアする
             ' A good frame resets only the BCC retry count.
             Clear_Counter(False, False, False, True, False) '今までのエラー計数をクリアする
             Pro_ErrCode = 0
@@ -2723,7 +2722,8 @@ Public Class DF870Comm
 
             End Select
         Else  'CHECK_BCC
-
+            ' A bad reply to an exchange of the PC's keeps its method and is asked for again: the
+            ' EOT is sent again. A bad frame while no exchange is under way is dropped.
             If F_Method <> METHOD_CLEAR Then
                 Call Error_Retry("BCC")
             End If

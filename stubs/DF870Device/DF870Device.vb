@@ -1,7 +1,8 @@
 ' Stand-in for the DF870 body composition analyzer, a device. It offers itself as /dev/ttyUSB<n>, a
 ' link to one end of a socat pty pair, and speaks the device's side of the serial protocol that
 ' DF870Comm reads and writes: it plays a measurement from Result, answers the PC's commands and
-' prints what it receives, decoded.
+' prints what it receives, decoded. An EOT right after an EOT (the PC asking again, as after a
+' reply with a bad BCC) gets the last frame again; BadBccs sends frames with a wrong BCC.
 Public Class DF870Device
     Implements IDisposable
 
@@ -22,6 +23,8 @@ Public Class DF870Device
     Public ReadOnly Records As New List(Of String)
     ''' <summary>How many more ENQs get NAK instead of ACK.</summary>
     Public Naks As Integer
+    ''' <summary>How many more frames go out with a wrong BCC.</summary>
+    Public BadBccs As Integer
     ''' <summary>While set, the device answers nothing.</summary>
     Public Mute As Boolean
     Public Log As Action(Of String) = AddressOf Console.WriteLine
@@ -32,6 +35,8 @@ Public Class DF870Device
     Private ReadOnly Guest As New Dictionary(Of String, String)
     Private Command As String = ""
     Private LastComplete As String = ""
+    Private LastFrame As String = ""
+    Private AfterEot As Boolean
     Private NextRecord As Integer
 
     Public Sub New(n As Integer)
@@ -63,7 +68,18 @@ Public Class DF870Device
     End Function
 
     Public Sub Send(status As String, fields As String)
-        Write(Frame(status, fields))
+        LastFrame = Frame(status, fields)
+        SendLast()
+    End Sub
+
+    ''' <summary>Writes the last frame; while BadBccs lasts, with its BCC changed.</summary>
+    Private Sub SendLast()
+        Dim data = LastFrame
+        If BadBccs > 0 Then
+            BadBccs -= 1
+            data = data.Substring(0, data.Length - 2) & ChrW(AscW(data(data.Length - 2)) Xor 1) & CR
+        End If
+        Write(data)
     End Sub
 
     ''' <summary>Someone steps on: S frames while the weight settles, then P with the weight.</summary>
@@ -124,6 +140,8 @@ Public Class DF870Device
                 Send(" ", LastComplete)
             Case "20"
                 Send(" ", "")
+            Case "again"
+                SendLast()
             Case "81"
                 NextRecord = 0
             Case "82"
@@ -155,6 +173,7 @@ Public Class DF870Device
                     Case 0
                         If c = ENQ Then
                             Log("<ENQ>")
+                            AfterEot = False
                             Write(If(Naks > 0, NAK, ACK))
                             If Naks > 0 Then Naks -= 1
                         ElseIf c = SOH Then
@@ -162,8 +181,9 @@ Public Class DF870Device
                             state = 1
                         ElseIf c = EOT Then
                             Log("<EOT>")
-                            Dim method = Mid(Command, 3, 2)
+                            Dim method = If(AfterEot, "again", Mid(Command, 3, 2))
                             Command = ""
+                            AfterEot = True
                             Threading.ThreadPool.QueueUserWorkItem(Sub() Act(method))
                         End If
                     Case 1

@@ -66,9 +66,9 @@ Public Class CommTests
     Public Sub Receive_FrameWithBadBccIsNotTaken()
         Using link As New Link(N)
             Dim comm = link.Open()
-            Dim frame = DF870Device.DF870Device.Frame("P", "WT  62.4,")
-            link.Device.Write(frame.Substring(0, frame.Length - 2) & ChrW(AscW(frame(frame.Length - 2)) Xor 1) & vbCr)
-            link.Device.Write(DF870Device.DF870Device.Frame("W", ""))
+            link.Device.BadBccs = 1
+            link.Device.Send("P", "WT  62.4,")
+            link.Device.Send("W", "")
             Assert.True(link.Raised("Ready " & WM_WAIT_MEAKEY))
             Assert.Equal(0, link.Count("DataFixed " & WM_WEIGHT))
             Assert.Equal(0!, comm.Weight)
@@ -205,18 +205,26 @@ Public Class CommTests
     End Sub
 
     <Fact>
-    Public Sub Nak_RetriedAndPastRetryNumWorkingError12()
+    Public Sub NakAndBadBcc_RetriedAndPastRetryNumWorkingError12OrAnswerFalse()
         Using link As New Link(N)
             Dim comm = link.Open()
             link.Device.Naks = 2
             comm.Comm_Check()
             Assert.True(link.Raised("Answer True"))
             Assert.True(link.Printed.FindAll(Function(l) l = "<ENQ>").Count >= 3)
+            link.Device.BadBccs = 1
+            comm.Comm_Check()
+            Assert.True(link.Raised("Answer True", 2))
             link.Device.Naks = 100
             comm.Start()
             Assert.True(link.Raised("WorkingError " & ERR_NAK, 1, 15))
             Assert.True(link.Printed.FindAll(Function(l) l = "<ENQ>").Count >= 3 + Retry_Num + 1)
             Assert.Null(link.Received("ZS00"))
+            link.Device.Naks = 0
+            link.Device.BadBccs = 100
+            comm.Comm_Check()
+            Assert.True(link.Raised("Answer False"))
+            Assert.Equal(2, link.Count("Answer True"))
         End Using
     End Sub
 
