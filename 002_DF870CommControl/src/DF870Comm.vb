@@ -2088,7 +2088,7 @@ Public Class DF870Comm
             Measure_Data(I) = 0
             Judg_Data(I) = 0
         Next
-        For I = I_FQ To 19
+        For I = I_FQ To 20
             Imp_Data(I) = 0
         Next
         Clear_Property = True

@@ -233,11 +233,22 @@ Public Class CommTests
         Using link As New Link(N)
             Dim comm = link.Open()
             Assert.False(comm.Clear_Property())
-            link.Device.Send(" ", "WT  62.4,BP  22.5,LC     4,HI 170.5,AG    35,")
+            Dim imp = ""
+            For Each khz In {20, 100}
+                imp &= DF870Device.DF870Device.Field("FQ", khz)
+                For Each limb In {"RA", "LA", "RL", "LL", "TR", "AZ", "TA", "TB", "TL", "TN"}
+                    imp &= DF870Device.DF870Device.Field(limb, 12.45)
+                Next
+            Next
+            link.Device.Send(" ", "WT  62.4,BP  22.5,LC     4,HI 170.5,AG    35," & imp)
             Assert.True(link.Raised("DataFixed " & WM_COMPLETE))
+            Assert.Equal(12.45!, comm.Imp_100k_LL_Trunk)
             Assert.True(comm.Clear_Property())
             Assert.Equal({0!, 0!, 0!, 0!}, {comm.Weight, comm.FatP, comm.FatP_Judgment, comm.BHeight})
             Assert.Equal(0, comm.Age)
+            For Each p In GetType(DF870CommControl.DF870Comm).GetProperties().Where(Function(x) x.Name.StartsWith("Imp_"))
+                Assert.True(0! = p.GetValue(comm), p.Name)
+            Next
         End Using
     End Sub
 
