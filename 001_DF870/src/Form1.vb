@@ -253,7 +253,8 @@ Public Class Form1
             Return
         End If
 
-        ' A port must be selected here. SelectedItem is Nothing when no serial port was found.
+        ' SelectedItem is Nothing when no serial port was found: there is nothing to open.
+        If cmbPortName.SelectedItem Is Nothing Then Return
         DF870Comm1.PortName = cmbPortName.SelectedItem.ToString()
 
         ' コンボボックスから選択されたボーレートを取得

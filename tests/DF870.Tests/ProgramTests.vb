@@ -165,13 +165,16 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
-    Public Sub Connect_RefusedPortGivesTheMessageAndTheButtonStaysConnect()
+    Public Sub Connect_NoPortOrARefusedPortLeavesTheButtonAtConnect()
         Using form As New DF870通信ソフト.Form1
             form.Show()
             Dim ports = Find(Of ComboBox)(form, "cmbPortName")
+            Dim button = Find(Of Button)(form, "ConnectButton")
+            ports.Items.Clear()
+            button.PerformClick()
+            Assert.Equal("接続", button.Text)
             ports.Items.Add("/dev/ttyUSB98")
             ports.SelectedItem = "/dev/ttyUSB98"
-            Dim button = Find(Of Button)(form, "ConnectButton")
             Assert.Equal("通信エラー", MessageOf(AddressOf button.PerformClick))
             Assert.Equal("接続", button.Text)
         End Using
