@@ -2232,8 +2232,9 @@ Public Class DF870Comm
                 Case EOT
                     F_Send_EOT = True
 
-                    ' An error code set by Error_Counter is reported only here, once its closing
-                    ' EOT has been fully sent. It is then cleared so later calls are not refused.
+                    ' An error code set by Error_Counter is reported here, once its closing EOT
+                    ' has been fully sent (Timer_OutputTime_Tick reports it when that EOT cannot go
+                    ' out). It is then cleared so later calls are not refused.
                     If Pro_ErrCode <> 0 Then
 
                         ' A failed communication check is reported through Answer(False) instead
@@ -2309,6 +2310,20 @@ Public Class DF870Comm
     Private Sub Timer_OutputTime_Tick(sender As Object, e As Timers.ElapsedEventArgs)
 
         Timer_OutputTime.Enabled = False
+        ' The closing EOT of an exchange that ran out of retries could not be sent either. The
+        ' error is reported now, as Timer_Output_Tick reports it once that EOT has gone out.
+        If Pro_ErrCode <> 0 Then
+            If F_Method = METHOD_COMM_CHECK Then
+                F_Answer = False
+                RaiseEvent Answer(F_Answer)
+            Else
+                RaiseEvent WorkingError(Pro_ErrCode)
+            End If
+            Pro_ErrCode = 0
+            F_Method = METHOD_CLEAR
+            Comm_Mode = W_SOH_F
+            Exit Sub
+        End If
         Call Error_Retry("TO_Out")
 
     End Sub
@@ -2887,7 +2902,8 @@ Check_End:
     '  EOTを送信する
     Private Sub Error_Counter(ByVal Kind As String)
         ' Runs once retries are used up. It sets the error code and sends EOT, and
-        ' Timer_Output_Tick reports the code after EOT has gone out.
+        ' Timer_Output_Tick reports the code after EOT has gone out (Timer_OutputTime_Tick if it
+        ' cannot).
         Call Clear_Counter(True, True, True, True, True)  ' 全てのエラーカウントを0にする
         Select Case Kind
             Case "NAK"

@@ -39,6 +39,8 @@ Public Class SerialPump
                 For Each port In found
                     If port.IsOpen AndAlso port.BytesToRead > 0 Then raise.Invoke(port, New Object() {args})
                 Next
+            Catch ex As IO.IOException
+                ' the port's device is gone: a real port raises nothing then
             Catch ex As Exception
                 Console.Error.WriteLine(ex)
             End Try

@@ -205,7 +205,7 @@ Public Class CommTests
     End Sub
 
     <Fact>
-    Public Sub NakAndBadBcc_RetriedAndPastRetryNumWorkingError12OrAnswerFalse()
+    Public Sub NakBadBccAndOutputTimeout_RetriedAndPastRetryNumWorkingErrorOrAnswerFalse()
         Using link As New Link(N)
             Dim comm = link.Open()
             link.Device.Naks = 2
@@ -225,6 +225,9 @@ Public Class CommTests
             comm.Comm_Check()
             Assert.True(link.Raised("Answer False"))
             Assert.Equal(2, link.Count("Answer True"))
+            link.Device.Dispose()
+            comm.Start()
+            Assert.True(link.Raised("WorkingError " & ERR_TIMEOUT, 1, 100))
         End Using
     End Sub
 
