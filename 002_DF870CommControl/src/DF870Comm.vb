@@ -532,7 +532,7 @@ Public Class DF870Comm
                         Else
                             可視化 = 可視化 & " "
                         End If
-                    Case Is > " ", Is <= "~", "｡" To "ﾟ"
+                    Case "!" To "~", "｡" To "ﾟ"
                         可視化 = 可視化 & C
                     Case Is > "~"
                         可視化 = 可視化 & "<" & Right("0" & Hex(Asc(C)), 2) & ">"
