@@ -2244,9 +2244,9 @@ Public Class DF870Comm
                             RaiseEvent Answer(F_Answer)
                         Else
                             RaiseEvent WorkingError(Pro_ErrCode)
-                            Pro_ErrCode = 0
 
                         End If
+                        Pro_ErrCode = 0
                         F_Method = METHOD_CLEAR
                     End If
 
