@@ -1,5 +1,3 @@
-Imports DF870CommControl.DF870Comm
-
 ''' <summary>
 ''' The component DF870Comm as a caller uses it, on the DF870 stand-in over a pty.
 ''' </summary>
