@@ -2582,24 +2582,24 @@ Public Class DF870Comm
             S_Receive = Mid(Receive_Data, InStr(1, Receive_Data, STX) - 1, 1)
 
             Select Case S_Receive
-                Case "R"
+                Case S_WAIT_R
                     Pro_WorkingMode = WM_ELSE
                     If W_PreMode <> Pro_WorkingMode Then
                         RaiseEvent Ready(Pro_WorkingMode)
                     End If
 
-                Case "I"
+                Case S_INITIAL_I
                     Comm_Mode = W_SOH_F
                     Pro_WorkingMode = WM_INITIAL
                     If W_PreMode <> Pro_WorkingMode Then
                         RaiseEvent DataChange(Pro_WorkingMode)
                     End If
 
-                Case "S", "M"
+                Case S_MEA_WEIGHT_S, S_MINUS_M
                     ' Gross weight is the six characters before the first comma. For example, "GW
                     ' 62.4," yields "  62.4", which gives 62.4.
                     Result = CSng(Val(Mid(Receive_Data, InStr(1, Receive_Data, ",") - 6, 6)))
-                    If S_Receive = "S" Then
+                    If S_Receive = S_MEA_WEIGHT_S Then
                         Pro_WorkingMode = WM_MEA_WEIGHT
                     Else
                         Pro_WorkingMode = WM_MINUS
@@ -2615,10 +2615,10 @@ Public Class DF870Comm
                     Else
                         RaiseEvent DataChange(Pro_WorkingMode)
                     End If
-                Case "O", "U"
+                Case S_OVER_O, S_UNDER_U
                     '重量超過、過小の知らせ
                     Pro_WorkingMode = WM_MEA_WEIGHT
-                    If S_Receive = "O" Then
+                    If S_Receive = S_OVER_O Then
                         Pro_ErrCode = ERR_OVER
                     Else
                         Pro_ErrCode = ERR_UNDER
@@ -2628,10 +2628,10 @@ Public Class DF870Comm
                     RaiseEvent WorkingError(Pro_ErrCode)
                     Pro_ErrCode = 0
                     Pro_WorkingMode = WM_ELSE
-                Case "H", "L"
+                Case S_INIT_HIGH_H, S_INIT_LOW_L
                     '初期化レンジ上限、下限
                     Pro_WorkingMode = WM_INITIAL
-                    If S_Receive = "H" Then
+                    If S_Receive = S_INIT_HIGH_H Then
                         Pro_ErrCode = ERR_INIT_HIGH
                     Else
                         Pro_ErrCode = ERR_INIT_LOW
@@ -2639,16 +2639,16 @@ Public Class DF870Comm
                     RaiseEvent WorkingError(Pro_ErrCode)
                     Pro_ErrCode = 0
                     Pro_WorkingMode = WM_ELSE
-                Case "B"
+                Case S_ERR2_B
                     Pro_WorkingMode = WM_WEIGHT
                     Pro_ErrCode = ERR_E2
                     RaiseEvent WorkingError(Pro_ErrCode)
                     Pro_ErrCode = 0
                     ' Unlike the other error replies, "B" leaves the mode at WM_WEIGHT.
                     Pro_WorkingMode = WM_WEIGHT
-                Case "A", "C"
+                Case S_ERR1_A, S_ERR3_C
                     Pro_WorkingMode = WM_MEA_IMP
-                    If S_Receive = "A" Then
+                    If S_Receive = S_ERR1_A Then
                         Pro_ErrCode = ERR_E1
                     Else
                         Pro_ErrCode = ERR_E3
@@ -2659,17 +2659,17 @@ Public Class DF870Comm
                     ' which Start_FAT is accepted outside debug modes 1 and 3.
                     Pro_WorkingMode = WM_WAIT_MEAKEY
 
-                Case "P"
+                Case S_WEIGHT_P
                     Pro_WorkingMode = WM_WEIGHT
                     '-------- 測定完了時にデータを保存 --------
                     Call Save_Data()
                     RaiseEvent DataFixed(Pro_WorkingMode)
 
-                Case "W"
+                Case S_MEAKEY_W
                     Pro_WorkingMode = WM_WAIT_MEAKEY
                     RaiseEvent Ready(Pro_WorkingMode)
 
-                Case "X"
+                Case S_DOWN_X
                     'ロジカルＤＯＷＮ
                     If W_PreMode <> WM_COMPLETE Then
                         Pro_ErrCode = ERR_DOWN
@@ -2679,8 +2679,8 @@ Public Class DF870Comm
                         Pro_WorkingMode = WM_ELSE
                     End If
 
-                Case "F", "G"
-                    If S_Receive = "F" Then
+                Case S_MEA_IMP_F, S_MEASURE_G
+                    If S_Receive = S_MEA_IMP_F Then
                         Pro_WorkingMode = WM_MEA_IMP
                     Else
                         Pro_WorkingMode = WM_MEASURE
@@ -2689,7 +2689,7 @@ Public Class DF870Comm
                         RaiseEvent DataChange(Pro_WorkingMode)
                     End If
 
-                Case " "
+                Case S_COMPLETE_
                     ' The complete status answers a communication check. Otherwise it carries a
                     ' full result set.
                     If F_Sub = METHOD_COMM_CHECK Then
@@ -2723,13 +2723,13 @@ Public Class DF870Comm
                             RaiseEvent DataFixed(Pro_WorkingMode)
                         End If
                     End If
-                Case "Q"
+                Case S_ON_Q
                     Pro_WorkingMode = WM_ON
                     If W_PreMode <> Pro_WorkingMode Then
                         RaiseEvent DataChange(Pro_WorkingMode)
                     End If
 
-                Case "Z"
+                Case S_ZEROERR
                     Pro_ErrCode = ERR_ZERO
                     RaiseEvent WorkingError(Pro_ErrCode)
                     Pro_ErrCode = 0
