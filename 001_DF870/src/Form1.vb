@@ -284,12 +284,12 @@ Public Class Form1
     Private Sub cmd_Clear_Click(sender As Object, e As EventArgs) Handles Button1.Click
 
         Dim i As Integer
-        For i = 0 To 3
+        For i = P_HEIGHT To P_SEX
             FG_Personal.Rows(i).Cells(1).Value = String.Empty
         Next
-        ' 0 To 3 and 0 To 23 cover exactly the rows added in Form_Load. These loops must widen if
-        ' rows are added.
-        For i = 0 To 23
+        ' P_HEIGHT To P_SEX and D_WEIGHT To D_WATER cover exactly the rows added in Form_Load. These
+        ' loops must widen if rows are added.
+        For i = D_WEIGHT To D_WATER
             FG_Data.Rows(i).Cells(1).Value = String.Empty
             FG_Data.Rows(i).Cells(2).Value = String.Empty
         Next i
@@ -366,8 +366,8 @@ Public Class Form1
                     処理 = DF870Comm1.WorkingMode
                 End If
                 MsgBox("通信エラーが発生しました。接続を確認して下さい。" & ControlChars.CrLf & "発生状態：" & 処理 & "　　エラーコード：" & DF870Comm1.ErrorCode, vbCritical, "通信エラー")
-            ' Error code 22 only restarts the settings-file polling.
-            Case 22
+            ' ERR_E2 only restarts the settings-file polling.
+            Case DF870Comm1.ERR_E2
                 Timer1.Enabled = True
             Case DF870Comm1.ERR_PORT
                 ' During a port check the error is only recorded in エラーなし. Otherwise the port is
@@ -497,7 +497,7 @@ Public Class Form1
         FG_Data.Columns(0).DefaultCellStyle.BackColor = Color.LightYellow
         FG_Data.ClearSelection()
 
-        DF870Comm1.DFxxx = 0
+        DF870Comm1.DFxxx = DF870Comm1.DEF_DF870
         回数 = 0
         ロード中 = False
     End Sub
@@ -790,14 +790,14 @@ ChkObj:
 
         '個人データ表示
         g_view = FG_Personal
-        g_view.Rows(0).Cells(1).Value = Format(測定データ(M_HEIGHT), "0.0")
-        g_view.Rows(1).Cells(1).Value = Format(測定データ(M_WAIST), "0")
-        g_view.Rows(2).Cells(1).Value = Format(測定データ(M_AGE), "0")
+        g_view.Rows(P_HEIGHT).Cells(1).Value = Format(測定データ(M_HEIGHT), "0.0")
+        g_view.Rows(P_WAIST).Cells(1).Value = Format(測定データ(M_WAIST), "0")
+        g_view.Rows(P_AGE).Cells(1).Value = Format(測定データ(M_AGE), "0")
         ' Sex code 0 is shown as 女性, and any other value as 男性.
         If 測定データ(M_SEX) = 0 Then
-            g_view.Rows(3).Cells(1).Value = "女性"
+            g_view.Rows(P_SEX).Cells(1).Value = "女性"
         Else
-            g_view.Rows(3).Cells(1).Value = "男性"
+            g_view.Rows(P_SEX).Cells(1).Value = "男性"
         End If
         g_view = Nothing
 

@@ -605,7 +605,7 @@ Public Class DF870Comm
             End If
 
             ' The working mode resets on both open and close.
-            Pro_WorkingMode = 0
+            Pro_WorkingMode = WM_ELSE
             Try
                 If value = True Then
                     SerialPort1.Open()
@@ -1885,7 +1885,7 @@ Public Class DF870Comm
                 Send_Guest = False
                 Exit Function
             Else  '現在の動作中は限定されている
-                If Kind = 0 Then
+                If Kind = M_GWRITE Then
                     If Pro_WorkingMode <> WM_START_WEIGHT And _
                             Pro_WorkingMode <> WM_MEA_WEIGHT And _
                             Pro_WorkingMode <> WM_MINUS And _
@@ -2078,13 +2078,13 @@ Public Class DF870Comm
 
 
         ' P_WEEKS (index 5) is skipped. P_DXA and the end-date slots are left unchanged.
-        For I = 0 To P_SEX '#0 〜 4
+        For I = P_NO To P_SEX '#0 〜 4
             Personal_Data(I) = Personal_Default(I)
         Next
         For I = P_M_YEAR To P_CT '#6 〜 10
             Personal_Data(I) = Personal_Default(I)
         Next
-        For I = 0 To M_LASTNO '0-52
+        For I = M_Weight To M_LASTNO '0-52
             Measure_Data(I) = 0
             Judg_Data(I) = 0
         Next
@@ -2413,7 +2413,7 @@ Public Class DF870Comm
         For I = M_Weight To M_LASTNO       '00-52
             Measure_Header(I) = S(I)
         Next
-        For I = 0 To M_JDGMAX   '00-40
+        For I = M_Weight To M_JDGMAX   '00-40
             Judg_Header(I) = S2(I)
         Next
 
@@ -2422,7 +2422,7 @@ Public Class DF870Comm
         ' Decimal places used when sending each personal field. HI and DS use one decimal.
         S2 = {0, 0, 1, 0, 0, 0, 0, 0, 0, _
               0, 0, 1}
-        For I = 0 To P_DXA  '00-11
+        For I = P_NO To P_DXA  '00-11
             Personal_Header(I) = S(I)
             Personal_Point(I) = S2(I)
         Next
@@ -2433,7 +2433,7 @@ Public Class DF870Comm
         ' 210, age is 5 to 99, sex is 0 to 1 and year is 2018 to 2099.
         S2 = New Single() {4, 150, 210, 99, 1, 99, 2099, 12, 31, _
               800, 500, 50}
-        For I = 0 To P_DXA  '00-11
+        For I = P_NO To P_DXA  '00-11
             Personal_Lower(I) = S(I)
             Personal_Upper(I) = S2(I)
         Next
@@ -2444,7 +2444,7 @@ Public Class DF870Comm
         ' Decimal places used when sending each impedance value.
         S2 = {0, 1, 1, 1, 1, 2, 1, 2, 2, 2, _
               2}
-        For I = 0 To I_LL_TR
+        For I = I_FQ To I_LL_TR
             Imp_Header(I) = S(I)
             Imp_Point(I) = S2(I)
         Next
@@ -2453,7 +2453,7 @@ Public Class DF870Comm
              100}
         S2 = New Single() {100, 700, 700, 700, 700, 100, 1200, 800, 800, 800, _
               800}
-        For I = 0 To I_LL_TR
+        For I = I_FQ To I_LL_TR
             Imp_Lower(I) = S(I)
             Imp_Upper(I) = S2(I)
         Next
@@ -2516,7 +2516,7 @@ Public Class DF870Comm
         Pro_Gross = 0
         Pro_Clothes = 0
 
-        Pro_WorkingMode = 0    '動作状態表示 無し
+        Pro_WorkingMode = WM_ELSE    '動作状態表示 無し
         Pro_ErrCode = 0
 
         For I = P_NO To P_CT
@@ -2800,7 +2800,7 @@ Public Class DF870Comm
                     ' Tables are searched in the order measurement, judgment, personal, impedance,
                     ' and the first match wins. An ID that appears in more than one table, or
                     ' twice in one table, only ever fills its first index.
-                    For I = 0 To M_LASTNO
+                    For I = M_Weight To M_LASTNO
                         If M_ID = Measure_Header(I) Then
 
                             Measure_Data(I) = M_Value
@@ -2808,7 +2808,7 @@ Public Class DF870Comm
                         End If
                     Next
 
-                    For I = 0 To M_JDGMAX
+                    For I = M_Weight To M_JDGMAX
                         If M_ID = Judg_Header(I) Then
 
                             Judg_Data(I) = CInt(M_Value)
@@ -2816,7 +2816,7 @@ Public Class DF870Comm
                         End If
                     Next
                     ' Only personal indices 0 to P_CT are accepted from replies.
-                    For I = 0 To P_CT
+                    For I = P_NO To P_CT
                         '個人データとCTの保存
                         If M_ID = Personal_Header(I) Then
                             ' A weeks value of 99 sets F_Memory and stops parsing the rest of this
@@ -3010,7 +3010,7 @@ Check_End:
                 A_Text = A_Text & S_Text
 
             Case METHOD_GUEST
-                If Guest_Kind = 0 Then
+                If Guest_Kind = M_GWRITE Then
                     ' Guest Kind 0 sends WA, HI, AG and SE. Height uses one decimal, and the
                     ' others use CStr. Clothes follows with two decimals and CT with none.
                     For I = P_WAIST To P_SEX   'ゲストデータ
