@@ -172,9 +172,7 @@ Public Class Form1
         ' DLLのロードができない場合にエラーへの対応を行う
         '-------------------------------------------------------
         Try
-            Dim strFilePath As String = "DF870CommControl.dll"
-            Dim asm As System.Reflection.Assembly
-            asm = System.Reflection.Assembly.LoadFrom(strFilePath)
+            System.Reflection.Assembly.LoadFrom("DF870CommControl.dll")
         Catch ex As FileNotFoundException
             ' Only a missing DLL is reported here, and loading continues after the message.
             MessageBox.Show("DF870CommControl.dllが見つかりません", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Error)
@@ -522,7 +520,6 @@ Public Class Form1
         Dim 開始位置 As Integer
         Dim fs As DateTime
         Dim 設定文字列 As String
-        Dim 変数 As String
 
         fs = File.GetLastWriteTime(設定ファイル)
         設定文字列 = File.GetLastAccessTime(設定ファイル)
@@ -544,14 +541,12 @@ Public Class Form1
                     If 設定文字列 = String.Empty Then
                         Exit Do
                     End If
-                    変数 = 設定文字列
                     '測定番号を結合し文字列取出し
-                    設定値(番号) = 変数
+                    設定値(番号) = 設定文字列
                     Exit Do
                 Else
-                    変数 = Mid(設定文字列, 1, 開始位置 - 1)
                     '測定番号を結合し文字列取出し
-                    設定値(番号) = 変数
+                    設定値(番号) = Mid(設定文字列, 1, 開始位置 - 1)
                     番号 = 番号 + 1
                     If 番号 = 6 Then
                         Exit Do
@@ -705,7 +700,6 @@ Public Class Form1
         Dim str As String
         Dim i As Integer
         Dim abc_error As Boolean
-        Dim kekka As MsgBoxResult
         ' Each separator is DQ_CO (quote, comma, quote), so every field ends up quoted. The line
         ' starts "Y/M/D","time" and the values follow. The order below is the file layout, and
         ' changing it changes what every reader of the file gets.
@@ -758,10 +752,9 @@ Public Class Form1
             If ファイルオープン中 = True Then
                 Exit Sub
             End If
-            kekka = MsgBox("データ読み出しファイル.csvを閉じて下さい。" + ControlChars.CrLf + "ファイルを閉じるとデータが更新されます。", vbCritical, "ファイルの書込エラー")
             ' The box offers only OK, so this always arms the 20 ms Timer3 retry loop. The line is
             ' rebuilt from 測定データ on each retry.
-            If kekka = MsgBoxResult.Ok Then
+            If MsgBox("データ読み出しファイル.csvを閉じて下さい。" + ControlChars.CrLf + "ファイルを閉じるとデータが更新されます。", vbCritical, "ファイルの書込エラー") = MsgBoxResult.Ok Then
                 ファイルオープン中 = True
                 Timer3.Enabled = True
                 Exit Sub

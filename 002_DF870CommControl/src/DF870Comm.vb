@@ -2598,7 +2598,7 @@ Public Class DF870Comm
                 Case S_MEA_WEIGHT_S, S_MINUS_M
                     ' Gross weight is the six characters before the first comma. For example, "GW
                     ' 62.4," yields "  62.4", which gives 62.4.
-                    Result = CSng(Val(Mid(Receive_Data, InStr(1, Receive_Data, ",") - 6, 6)))
+                    Result = Val(Mid(Receive_Data, InStr(1, Receive_Data, ",") - 6, 6))
                     If S_Receive = S_MEA_WEIGHT_S Then
                         Pro_WorkingMode = WM_MEA_WEIGHT
                     Else
@@ -2783,7 +2783,7 @@ Public Class DF870Comm
 
             ' Val reads leading numeric text and gives 0 when there is none, so a malformed value
             ' is stored as 0.
-            M_Value = CSng(Val(Mid(M_Text, 3, Pos - 3)))
+            M_Value = Val(Mid(M_Text, 3, Pos - 3))
 
             Select Case M_ID
 
@@ -2793,7 +2793,7 @@ Public Class DF870Comm
                 Case H_Clothes
                     Pro_Clothes = M_Value
                 Case H_Grav
-                    Pro_Grav = CInt(M_Value)
+                    Pro_Grav = M_Value
 
                 Case Else
 
@@ -2811,7 +2811,7 @@ Public Class DF870Comm
                     For I = M_Weight To M_JDGMAX
                         If M_ID = Judg_Header(I) Then
 
-                            Judg_Data(I) = CInt(M_Value)
+                            Judg_Data(I) = M_Value
                             GoTo Check_End
                         End If
                     Next
@@ -3020,7 +3020,7 @@ Check_End:
                             S_Text = Personal_Header(I) & Format(Personal_Data(I), "0.0") & ","
                         Else
 
-                            S_Text = Personal_Header(I) & CStr(Personal_Data(I)) & ","
+                            S_Text = Personal_Header(I) & Personal_Data(I) & ","
                         End If
                         A_Text = A_Text & S_Text
                     Next
@@ -3125,7 +3125,7 @@ Check_End:
         ' Builds the outgoing frame: SOH SOH, a two-digit field count, two spaces, STX, the
         ' command text, ETX. The BCC and CR are appended below. Right keeps only two digits, so a
         ' count of 100 or more would be sent as its last two digits.
-        S_Text = SOH & SOH & Right("00" & CStr(Kazu), 2) & "  " & STX & D_Text & ETX
+        S_Text = SOH & SOH & Right("00" & Kazu, 2) & "  " & STX & D_Text & ETX
 
         'BCC計算
         Dim BCC_Len As Integer
@@ -3194,46 +3194,41 @@ Check_End:
 
         First_Set()
 
-        Dim Value
-        Value = Data_Val
-
         Select Case Kind
             Case 0 'Personal
-                If Value < Personal_Lower(Data_Num) Then
+                If Data_Val < Personal_Lower(Data_Num) Then
                     ' A CT offset below its lower limit becomes 0 instead of the limit.
                     If Data_Num = P_OFFSET Then
 
-                        Value = 0
+                        Data_Val = 0
                     Else
-                        Value = Personal_Lower(Data_Num)
+                        Data_Val = Personal_Lower(Data_Num)
                     End If
-                ElseIf Value > Personal_Upper(Data_Num) Then
+                ElseIf Data_Val > Personal_Upper(Data_Num) Then
                     ' A CT offset or CT value above its upper limit becomes 0 instead of the
                     ' limit.
                     If Data_Num = P_OFFSET Or Data_Num = P_CT Then
 
-                        Value = 0
+                        Data_Val = 0
                     Else
-                        Value = Personal_Upper(Data_Num)
+                        Data_Val = Personal_Upper(Data_Num)
                     End If
                 End If
             Case 1 'Impedance
 
-                If Value < Imp_Lower(Data_Num) Then
-                    Value = Imp_Lower(Data_Num)
-                ElseIf Value > Imp_Upper(Data_Num) Then
-                    Value = Imp_Upper(Data_Num)
+                If Data_Val < Imp_Lower(Data_Num) Then
+                    Data_Val = Imp_Lower(Data_Num)
+                ElseIf Data_Val > Imp_Upper(Data_Num) Then
+                    Data_Val = Imp_Upper(Data_Num)
                 End If
         End Select
-        Check_Limit = Value
+        Check_Limit = Data_Val
     End Function
 
     ''' <summary>
     ''' Returns the stored impedance unchanged.
     ''' </summary>
     Private Function Check_Imp(Data_Num As Integer) As Single
-        Dim Value As Single
-        Value = Imp_Data(Data_Num)
-        Check_Imp = Value
+        Check_Imp = Imp_Data(Data_Num)
     End Function
 End Class
