@@ -518,14 +518,14 @@ Public Class Form1
         Timer1.Enabled = False
         Dim 番号 As Integer
         Dim 開始位置 As Integer
-        Dim fs As DateTime
+        Dim 更新時間 As DateTime
         Dim 設定文字列 As String
 
-        fs = File.GetLastWriteTime(設定ファイル)
+        更新時間 = File.GetLastWriteTime(設定ファイル)
         設定文字列 = File.GetLastAccessTime(設定ファイル)
-        If 前回更新時間 < fs Then
+        If 前回更新時間 < 更新時間 Then
             待避更新時間 = 前回更新時間
-            前回更新時間 = fs
+            前回更新時間 = 更新時間
             FileOpen(1, 設定ファイル, OpenMode.Input, OpenAccess.Read, OpenShare.Shared)
             設定文字列 = LineInput(1)
             FileClose(1)
@@ -699,7 +699,7 @@ Public Class Form1
     Private Sub ゲストデータ書込()
         Dim str As String
         Dim i As Integer
-        Dim abc_error As Boolean
+        Dim open_error As Boolean
         ' Each separator is DQ_CO (quote, comma, quote), so every field ends up quoted. The line
         ' starts "Y/M/D","time" and the values follow. The order below is the file layout, and
         ' changing it changes what every reader of the file gets.
@@ -741,12 +741,12 @@ Public Class Form1
         str = str & DQ_CO
 
         ' If the open fails, for example while the CSV is held open elsewhere as the message below
-        ' assumes, ChkObj sets abc_error. Resume Next then continues at the If below with no file
+        ' assumes, ChkObj sets open_error. Resume Next then continues at the If below with no file
         ' open.
         On Error GoTo ChkObj
         ' OpenMode.Output truncates the file, so it only ever holds the latest measurement.
         FileOpen(1, データファイル, OpenMode.Output)
-        If abc_error = True Then
+        If open_error = True Then
             ' After the first warning, later failed retries from Timer3 return silently until the
             ' open succeeds.
             If ファイルオープン中 = True Then
@@ -770,7 +770,7 @@ Public Class Form1
         Exit Sub
 
 ChkObj:
-        abc_error = True
+        open_error = True
         Resume Next
 
     End Sub
