@@ -555,7 +555,7 @@ Public Class Form1
                 設定文字列 = Mid(設定文字列, 開始位置 + 1)
             Loop Until 設定文字列 = String.Empty
             ' Timer1 stays off after a change while Timer2 sends the values. It restarts only on
-            ' WM_WEIGHT or error 22.
+            ' WM_WEIGHT or ERR_E2.
             Timer2.Enabled = True
             Exit Sub
         End If

@@ -3012,7 +3012,8 @@ Check_End:
             Case METHOD_GUEST
                 If Guest_Kind = M_GWRITE Then
                     ' Guest Kind 0 sends WA, HI, AG and SE. Height uses one decimal, and the
-                    ' others use CStr. Clothes follows with two decimals and CT with none.
+                    ' others are joined as they are. Clothes follows with two decimals and CT with
+                    ' none.
                     For I = P_WAIST To P_SEX   'ゲストデータ
 
                         If I = P_HEIGHT Then
